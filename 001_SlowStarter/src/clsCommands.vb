@@ -11,7 +11,7 @@ Public Class clsCommands
 
     Public Shared Sub SetOnHold(ByVal Hold As Boolean)
 
-        For Each Command In dictCommands.Values
+        For Each Command As clsSlowCommand In dictCommands.Values
             Command.OnHold = Hold
         Next
 
@@ -120,7 +120,7 @@ Public Class clsCommands
                 Dim CommandFile As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Solnovia Ixvaza\SlowStarter\Commands.txt"
                 Dim sb As New Text.StringBuilder
 
-                For Each Command In dictCommands.Values
+                For Each Command As clsSlowCommand In dictCommands.Values
                     Dim Line = JsonConvert.SerializeObject(Command)
                     sb.AppendLine(Line)
                 Next

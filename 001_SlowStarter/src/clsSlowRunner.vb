@@ -27,7 +27,7 @@ Public Class clsSlowRunner
             ' Blocks this thread, checking once a second until every command has reported its
             ' start.
             While CommandsToRun > 0
-                Threading.Thread.Sleep(1000)
+                System.Threading.Thread.Sleep(1000)
             End While
 
             ' Visible mode shows a message and keeps running. Hidden mode ends the whole process.

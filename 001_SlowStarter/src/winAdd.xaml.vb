@@ -27,15 +27,15 @@ Public Class winAdd
         ' A style other than these three leaves no radio button checked, and m_WindowStyle keeps
         ' its Normal default.
         Select Case Command.winStyle
-            Case Diagnostics.ProcessWindowStyle.Maximized
+            Case ProcessWindowStyle.Maximized
                 Me.rbMaximized.IsChecked = True
                 m_WindowStyle = ProcessWindowStyle.Maximized
 
-            Case Diagnostics.ProcessWindowStyle.Normal
+            Case ProcessWindowStyle.Normal
                 Me.rbNormal.IsChecked = True
                 m_WindowStyle = ProcessWindowStyle.Normal
 
-            Case Diagnostics.ProcessWindowStyle.Minimized
+            Case ProcessWindowStyle.Minimized
                 Me.rbMinimized.IsChecked = True
                 m_WindowStyle = ProcessWindowStyle.Minimized
 
