@@ -179,7 +179,7 @@ Public Class MainWindow
 
     Private Sub mnuFolder_Click(sender As Object, e As RoutedEventArgs) Handles mnuFolder.Click
         Try
-            Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\PellaRa\SlowStarter")
+            Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Solnovia Ixvaza\SlowStarter")
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

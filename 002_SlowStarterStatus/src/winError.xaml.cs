@@ -44,7 +44,7 @@ namespace SlowStarterStatus
 			oesb.Append(generatedText[0]);
 			foreach (var s in generatedText)
 			{
-				if (s.Contains(".vb:"))
+				if (s.Contains(".cs:"))
 				{
 					oesb.Append(s);
 				}
