@@ -13,36 +13,31 @@ Public Class RunTests
     End Function
 
     <Fact>
-    Public Sub HeldCommandStartsOnlyWhenReleased()
-        Dim Trace = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
-        Dim Started As Boolean = False
-        Dim Command As New clsSlowCommand("Touch", "/usr/bin/touch", Trace, 1, ProcessWindowStyle.Normal)
-        AddHandler Command.CommandFinished, Sub(c) Started = True
+    Public Sub CommandsStartAfterTheirDelayButNotWhileHeld()
+        Dim Traces = {Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString), Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)}
+        Dim AtOnce As New clsSlowCommand("Touch at once", "/usr/bin/touch", Traces(0), 0, ProcessWindowStyle.Normal)
+        Dim Delayed As New clsSlowCommand("Touch later", "/usr/bin/touch", Traces(1), 1, ProcessWindowStyle.Normal)
+        Dim Started As New List(Of String)
+        For Each Command As clsSlowCommand In {AtOnce, Delayed}
+            AddHandler Command.CommandFinished, Sub(c) Started.Add(c.Name)
+        Next
         clsStatus.Initialize()
-        clsCommands.AddCommand(Command)
+
+        AtOnce.Initiate()
+        Assert.Equal({"Touch at once"}, Started)
+        Assert.True(WaitFor(Function() File.Exists(Traces(0)), 5))
+
+        clsCommands.AddCommand(Delayed)
         clsCommands.SetOnHold(True)
-
-        Command.Initiate()
-        Assert.False(WaitFor(Function() Started OrElse File.Exists(Trace), 3))
-
+        Delayed.Initiate()
+        Assert.False(WaitFor(Function() Started.Count > 1 OrElse File.Exists(Traces(1)), 3))
         clsCommands.SetOnHold(False)
-        Assert.True(WaitFor(Function() Started AndAlso File.Exists(Trace), 5))
-        clsCommands.RemoveCommand("Touch")
-        File.Delete(Trace)
-    End Sub
+        Assert.True(WaitFor(Function() Started.Count > 1 AndAlso File.Exists(Traces(1)), 5))
 
-    <Fact>
-    Public Sub ZeroDelayCommandStartsWithinInitiate()
-        Dim Trace = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
-        Dim Started As Boolean = False
-        Dim Command As New clsSlowCommand("Touch now", "/usr/bin/touch", Trace, 0, ProcessWindowStyle.Normal)
-        AddHandler Command.CommandFinished, Sub(c) Started = True
-        clsStatus.Initialize()
-
-        Command.Initiate()
-        Assert.True(Started)
-        Assert.True(WaitFor(Function() File.Exists(Trace), 5))
-        File.Delete(Trace)
+        clsCommands.RemoveCommand("Touch later")
+        For Each Trace In Traces
+            File.Delete(Trace)
+        Next
     End Sub
 
 End Class
