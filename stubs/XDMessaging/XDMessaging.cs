@@ -17,11 +17,11 @@ namespace XDMessaging
 		public readonly ListenerFactory Listeners = new ListenerFactory();
 		public readonly BroadcasterFactory Broadcasters = new BroadcasterFactory();
 
+		static readonly string m_Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "XDMessaging")).FullName;
+
 		internal static string ChannelFile(string channel)
 		{
-			string folder = Path.Combine(Path.GetTempPath(), "XDMessaging");
-			Directory.CreateDirectory(folder);
-			return Path.Combine(folder, channel + ".txt");
+			return Path.Combine(m_Folder, channel + ".txt");
 		}
 	}
 
