@@ -77,9 +77,10 @@ Public Class MainWindow
             If clsCommon.NotHidden Then
                 DisplayCommands()
                 'Check if this program is starting automatically
-                Dim rkApp As RegistryKey = _
+                Using rkApp As RegistryKey = _
                     Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-                If rkApp.GetValueNames.Contains(My.Application.Info.ProductName) Then mnuAutoStart.IsChecked = True
+                    If rkApp.GetValueNames.Contains(My.Application.Info.ProductName) Then mnuAutoStart.IsChecked = True
+                End Using
             Else
                 ' Listen for control messages. XDMessaging has 3 modes, just change the TransportMode to use a different one.
                 m_Listener = m_Client.Listeners.GetListenerForMode(XDTransportMode.Compatibility)
@@ -119,17 +120,18 @@ Public Class MainWindow
             ' Example: DirectoryPath "C:\Apps" and ProductName "SlowStarter" give
             ' "C:\Apps\SlowStarter.exe", plus " Hidden" when enabled.
             Dim KeyValue As String = String.Format("{0}\{1}.exe", My.Application.Info.DirectoryPath, KeyName)
-            Dim rkApp As RegistryKey = _
+            Using rkApp As RegistryKey = _
                 Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-            ' A checkable menu item toggles IsChecked before Click fires, so this tests the state
-            ' the user just chose.
-            If mnuAutoStart.IsChecked Then
-                KeyValue &= " Hidden"
-                ' The value name is the product name, which Loaded looks for to set the menu tick.
-                rkApp.SetValue(KeyName, KeyValue)
-            Else
-                If rkApp.GetValueNames.Contains(KeyName) Then rkApp.DeleteValue(KeyName)
-            End If
+                ' A checkable menu item toggles IsChecked before Click fires, so this tests the state
+                ' the user just chose.
+                If mnuAutoStart.IsChecked Then
+                    KeyValue &= " Hidden"
+                    ' The value name is the product name, which Loaded looks for to set the menu tick.
+                    rkApp.SetValue(KeyName, KeyValue)
+                Else
+                    If rkApp.GetValueNames.Contains(KeyName) Then rkApp.DeleteValue(KeyName)
+                End If
+            End Using
 
 
         Catch ex As Exception

@@ -30,7 +30,10 @@ Public Class clsLogger
                 My.Computer.FileSystem.WriteAllText(m_LogFile, logdata, True)
             End If
         Catch ex As Exception
+            ' ShowError logs too, so logging is off while it shows this failure.
+            Logging = False
             clsError.ShowError(ex)
+            Logging = True
 
         End Try
     End Sub

@@ -62,28 +62,29 @@ Public Class clsUpdate
         Dim Status As Boolean = False
         Try
             dict = New Dictionary(Of String, String)
-            Dim webc As New WebClient
-            Dim stream As Stream
-            Dim reader As StreamReader
-            Try
-                webc.Headers.Add("User-Agent: Other")
-                stream = webc.OpenRead(VersionFile)
+            Using webc As New WebClient
+                Dim stream As Stream
+                Try
+                    webc.Headers.Add("User-Agent: Other")
+                    stream = webc.OpenRead(VersionFile)
 
-            Catch ex As Exception
-                Return False
-            End Try
-            reader = New StreamReader(stream)
+                Catch ex As Exception
+                    Return False
+                End Try
+                Using reader As New StreamReader(stream)
 
-            While reader.Peek >= 0
-                ' Split on each whitespace character: "App 1.2.3" is kept, "App  1.2.3" with two
-                ' spaces gives three parts and is skipped. A repeated name throws in Add.
-                Dim line() As String = reader.ReadLine.Split
-                If line.Count = 2 Then
-                    dict.Add(line(0), line(1))
-                    Status = True
-                End If
+                    While reader.Peek >= 0
+                        ' Split on each whitespace character: "App 1.2.3" is kept, "App  1.2.3" with two
+                        ' spaces gives three parts and is skipped. A repeated name throws in Add.
+                        Dim line() As String = reader.ReadLine.Split
+                        If line.Count = 2 Then
+                            dict.Add(line(0), line(1))
+                            Status = True
+                        End If
 
-            End While
+                    End While
+                End Using
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
 

@@ -55,9 +55,9 @@ Public Class winError
         Try
             Dim sDest As String = "developer@mail.example"
             Dim sSubj As String = $"Error in {txtProgram.Text}"
-            ' Line breaks in the body are percent-encoded as %0D%0A because a mailto URI cannot
-            ' carry raw line breaks.
-            Dim sMess As String = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{txtError.Text.Replace(ControlChars.CrLf, "%0D%0A")}"
+            ' The error text is percent-encoded, its line breaks as %0D%0A, because a mailto URI
+            ' cannot carry raw line breaks or reserved characters.
+            Dim sMess As String = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{Uri.EscapeDataString(txtError.Text.Replace(vbLf, vbCrLf))}"
             Dim sEmail As String = $"mailto:{sDest}?subject={sSubj}&body={sMess}"
 
             Process.Start(sEmail)

@@ -27,8 +27,6 @@ Public Class UpdateTests
         Dim Server As New Thread(Sub() ServeVersionList(Listener)) With {.IsBackground = True}
         Server.Start()
         WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", CType(Listener.LocalEndpoint, IPEndPoint).Port)
-        ' Mono holds a connection for each response stream that is left open, two at the most by default.
-        ServicePointManager.DefaultConnectionLimit = 10
 
         Assert.Equal("1.10.0", clsUpdate.CheckUpdate("SlowStarter", "1.9.5"))
         Assert.Equal(String.Empty, clsUpdate.CheckUpdate("SlowStarter", "1.10.0"))

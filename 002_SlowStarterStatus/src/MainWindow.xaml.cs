@@ -141,7 +141,7 @@ namespace SlowStarterStatus
 			{
 				btnPause.Visibility = Visibility.Collapsed;
 				btnPlay.Visibility = Visibility.Visible;
-				m_Broadcaster.SendToChannel("SolmezaSlowStarterControl", "Pause");
+				m_Broadcaster?.SendToChannel("SolmezaSlowStarterControl", "Pause");
 			}
 			catch (Exception ex)
 			{
@@ -156,7 +156,7 @@ namespace SlowStarterStatus
 			{
 				btnPlay.Visibility = Visibility.Collapsed;
 				btnPause.Visibility = Visibility.Visible;
-				m_Broadcaster.SendToChannel("SolmezaSlowStarterControl", "Resume");
+				m_Broadcaster?.SendToChannel("SolmezaSlowStarterControl", "Resume");
 			}
 			catch (Exception ex)
 			{
@@ -170,7 +170,7 @@ namespace SlowStarterStatus
 			try
 			{
 				txtStatus.Text = "Aborting!";
-				m_Broadcaster.SendToChannel("SolmezaSlowStarterControl", "Abort");
+				m_Broadcaster?.SendToChannel("SolmezaSlowStarterControl", "Abort");
 				m_Timer.Interval = new TimeSpan(0, 0, 2);
 				m_Timer.Start();
 			}

@@ -58,7 +58,7 @@ namespace SlowStarterStatus
 			{
 				string email = "support@slowstarter.example";
 				string subject = $"Error in {txtProgram.Text}";
-				string body = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{(txtError.Text.Replace("\r\n", "%0D%0A"))}";
+				string body = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{Uri.EscapeDataString(txtError.Text.Replace("\n", "\r\n"))}";
 
 				// This just opens default email program on client
 				System.Diagnostics.Process.Start($"mailto:{email}?subject={subject}&body={body}");
