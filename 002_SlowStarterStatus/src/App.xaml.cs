@@ -5,7 +5,7 @@ namespace SlowStarterStatus
 {
   public partial class Application
 	{
-		public Application() : base()
+		public Application()
 		{
 			this.Startup += Application_Startup;
 		}

@@ -1,10 +1,7 @@
 using XDMessaging;
 using XDMessaging.Entities.Listeners;
 using System;
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.Windows;
-using System.Windows.Controls;
 
 namespace SlowStarterStatus
 {
@@ -59,7 +56,7 @@ namespace SlowStarterStatus
 		}
 		IXDBroadcaster m_Broadcaster;
 
-		public MainWindow() : base()
+		public MainWindow()
 		{
 			this.Loaded += MainWindow_Loaded;
 			Closing += MainWindow_Closing;
@@ -112,10 +109,10 @@ namespace SlowStarterStatus
 		{
 			try
 			{
-				if (Operators.CompareString(e.DataGram.Channel, "SolmezaSlowStarter", false) == 0)
+				if (e.DataGram.Channel == "SolmezaSlowStarter")
 				{
 					txtStatus.Text = e.DataGram.Message;
-					if (Operators.CompareString(e.DataGram.Message, "Done", false) == 0)
+					if (e.DataGram.Message == "Done")
 					{
 						m_Timer.Interval = new TimeSpan(0, 0, 2);
 						m_Timer.Start();

@@ -1,7 +1,5 @@
+using System;
 using Microsoft.Win32;
-using Microsoft.VisualBasic;
-using System.Windows;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace SlowStarterStatus
 {
@@ -15,8 +13,8 @@ namespace SlowStarterStatus
 		public static void Load()
 		{
 			m_regKey = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\PellaRa\SlowStarter\StatusWindow", true);
-			Top = Conversions.ToDouble(m_regKey.GetValue("Top", -1));
-			Left = Conversions.ToDouble(m_regKey.GetValue("Left", -1));
+			Top = Convert.ToDouble(m_regKey.GetValue("Top", -1));
+			Left = Convert.ToDouble(m_regKey.GetValue("Left", -1));
 		}
 		public static void Save()
 		{

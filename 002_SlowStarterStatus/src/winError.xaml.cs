@@ -1,9 +1,5 @@
 using System;
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.Windows;
-using System.Windows.Controls;
-using SlowStarterStatus.My;
 
 namespace SlowStarterStatus
 {
@@ -11,7 +7,7 @@ namespace SlowStarterStatus
 	{
 		Exception m_Ex;
 		
-		public winError(Exception ex) : base()
+		public winError(Exception ex)
 		{
 			this.Loaded += winError_Loaded;
 
@@ -32,24 +28,23 @@ namespace SlowStarterStatus
 			var ai = My.MyWpfExtension.Application.Info;
 			txtProgram.Text = ai.ProductName;
 			txtVersion.Text = $"{ai.Version.Major}.{ai.Version.Minor}.{ai.Version.Build}" ;
-			ai = null;
-			txtTime.Text = DateAndTime.Now.ToShortDateString() + " " + DateAndTime.Now.ToLongTimeString();
+			txtTime.Text = DateTime.Now.ToShortDateString() + " " + DateTime.Now.ToLongTimeString();
 			txtOS.Text = My.MyWpfExtension.Computer.Info.OSFullName;
 			txtError.Text = FilterErrorText(m_Ex.ToString());
 		}
 		string FilterErrorText(string ErrorText)
 		{
-			string[] generatedText = ErrorText.Split(Conversions.ToCharArrayRankOne("\r"));
-			var oesb = new System.Text.StringBuilder();
-			oesb.Append(generatedText[0]);
-			foreach (var s in generatedText)
+			string[] records = ErrorText.Split('\r');
+			var sb = new System.Text.StringBuilder();
+			sb.Append(records[0]);
+			foreach (var record in records)
 			{
-				if (s.Contains(".cs:"))
+				if (record.Contains(".cs:"))
 				{
-					oesb.Append(s);
+					sb.Append(record);
 				}
 			}
-			return oesb.ToString();
+			return sb.ToString();
 		}
 
 		private void btnEmail_Click(object sender, RoutedEventArgs e)
@@ -63,7 +58,7 @@ namespace SlowStarterStatus
 				// This just opens default email program on client
 				System.Diagnostics.Process.Start($"mailto:{email}?subject={subject}&body={body}");
 			}
-			catch (Exception ex)
+			catch (Exception)
 			{
 				MessageBox.Show("Unable to create email");
 			}
