@@ -39,10 +39,10 @@ Public Class clsUpdate
 
     Public Shared Function CheckUpdate(assembly As Assembly) As String
         'Kontrollera om det finns en uppdatering av assemblyn
-        Dim Info As String() = assembly.FullName.Split(CType(",", Char))
+        Dim Info As String() = assembly.FullName.Split(","c)
         Dim ProgName As String = Info(0) 'Programnamnet
-        Dim Info2 As String() = Info(1).Split(CType("=", Char))
-        Dim FullVersion As String() = Info2(1).Split(CType(".", Char))
+        Dim VersionPair As String() = Info(1).Split("="c)
+        Dim FullVersion As String() = VersionPair(1).Split("."c)
         Dim Version As String = String.Join(".", FullVersion(0), FullVersion(1), FullVersion(2)) 'Versionen med max tre poster (x.x.x)
         Return CheckUpdate(ProgName, Version)
 
