@@ -33,18 +33,18 @@ Public Class clsSlowCommand
 
     End Sub
 
-    Public Sub New(ByVal Name As String, ByVal File As String, ByVal Interval As Integer, ByVal WinStyle As ProcessWindowStyle)
+    Public Sub New(ByVal Name As String, ByVal File As String, ByVal Delay As Integer, ByVal WinStyle As ProcessWindowStyle)
 
-        Me.New(Name, File, String.Empty, Interval, WinStyle)
+        Me.New(Name, File, String.Empty, Delay, WinStyle)
 
     End Sub
 
-    Public Sub New(ByVal Name As String, ByVal File As String, ByVal Arguments As String, ByVal Interval As Integer, ByVal WinStyle As ProcessWindowStyle)
+    Public Sub New(ByVal Name As String, ByVal File As String, ByVal Arguments As String, ByVal Delay As Integer, ByVal WinStyle As ProcessWindowStyle)
 
         Me.Name = Name
         Me.File = File
         Me.Arguments = Arguments
-        Me.Delay = Interval
+        Me.Delay = Delay
         Me.winStyle = WinStyle
 
     End Sub
